@@ -18,7 +18,7 @@ Imports System.Text.RegularExpressions
 ''' whether a target row is created, supply defaults, convert units and load pre-sampling rows from
 ''' the database.
 ''' </summary>
-Public Class EQEDD_ShellHandler
+Partial Public Class EQEDD_ShellHandler
     Inherits EddCustomHandler
 
 #Region " General Correlations "
