@@ -18,8 +18,18 @@ Module Program
                     count += PrintRows(table)
                 Next
                 Console.WriteLine("{0} errors", count)
+            Case "create"
+                LoadEdd(args(1))
+                Create(efd.Tables(args(2)), args(3), If(args.Length > 5, New EDDPackage(args(4)).Connection.ReadTables.Tables(args(5)), Nothing))
+            Case "presample"
+                Console.WriteLine(handler.PopulatePreSamplingEdd(efd, New EDDPackage(args(1), CInt(args(2))), args(3), args(4)))
+                For Each table As DataTable In efd.Tables
+                    PrintRows(table, False)
+                Next
             Case Else
-                Console.Error.WriteLine("usage: check <folder>")
+                Console.Error.WriteLine("usage: check <folder>" & vbLf &
+                    "       create <folder> <table> <function> [<database> <target-table>]" & vbLf &
+                    "       presample <database> <facility_id> <task_code> <Field|Lab>")
                 Return 2
         End Select
         Return 0
@@ -54,6 +64,24 @@ Module Program
         Next
     End Sub
 
+    ''' <summary>
+    ''' Calls the handler's function of that name for each row of the table, late bound, as the host
+    ''' calls the format's functions by name, with a new target row where the function takes one;
+    ''' prints what came back and the target row's filled columns.
+    ''' </summary>
+    Private Sub Create(ByVal table As DataTable, ByVal name As String, ByVal target As DataTable)
+        Dim takesTarget As Boolean = handler.GetType.GetMethod(name).GetParameters.Length = 2
+        For i As Integer = 0 To table.Rows.Count - 1
+            Dim targetRow As DataRow = If(takesTarget, target.NewRow, Nothing)
+            Dim arguments() As Object = If(takesTarget, {table.Rows(i), targetRow}, {table.Rows(i)})
+            Console.WriteLine("{0}: {1}", i + 1, Text(CallByName(handler, name, CallType.Method, arguments)))
+            If Not takesTarget Then Continue For
+            For Each column As DataColumn In target.Columns
+                If Not targetRow.IsNull(column) Then Console.WriteLine("  {0} = {1}", column.ColumnName, Text(targetRow(column)))
+            Next
+        Next
+    End Sub
+
     ''' <summary>Prints a table's rows tab-delimited under its column names, each row followed by its errors; returns how many.</summary>
     Private Function PrintRows(ByVal table As DataTable, Optional ByVal withErrors As Boolean = True) As Integer
         Dim count As Integer = 0
@@ -79,7 +107,7 @@ Module Program
     End Function
 
     Private Function Text(ByVal value As Object) As String
-        If TypeOf value Is Date Then Return CDate(value).ToString("yyyy-MM-dd")
-        Return value.ToString
+        If TypeOf value Is Date Then Return CDate(value).ToString(If(CDate(value).TimeOfDay = TimeSpan.Zero, "yyyy-MM-dd", "yyyy-MM-dd HH:mm"))
+        Return Convert.ToString(value, Globalization.CultureInfo.InvariantCulture)
     End Function
 End Module

@@ -50,6 +50,28 @@ Namespace EarthSoft.EDP
                       End Sub)
         End Sub
 
+        ''' <summary>
+        ''' Every table of the database, read into one DataSet as the host reads its target tables;
+        ''' a column declared INTEGER, REAL or DATETIME gets that type, any other is text.
+        ''' </summary>
+        Public Function ReadTables() As DataSet
+            Dim tables As New DataSet
+            Read("select m.name, p.name, upper(p.type) from sqlite_master m join pragma_table_info(m.name) p where m.type = 'table'",
+                 Sub(reader)
+                     Dim table As DataTable = If(tables.Tables(reader.GetString(0)), tables.Tables.Add(reader.GetString(0)))
+                     Select Case reader.GetString(2)
+                         Case "INTEGER" : table.Columns.Add(reader.GetString(1), GetType(Long))
+                         Case "REAL" : table.Columns.Add(reader.GetString(1), GetType(Double))
+                         Case "DATETIME" : table.Columns.Add(reader.GetString(1), GetType(Date))
+                         Case Else : table.Columns.Add(reader.GetString(1), GetType(String))
+                     End Select
+                 End Sub)
+            For Each table As DataTable In tables.Tables
+                Fill(tables, table.TableName, "select * from " & table.TableName)
+            Next
+            Return tables
+        End Function
+
         ' Runs sql with values as its parameters $0, $1, ... and hands each row it returns to onRow.
         Private Sub Read(ByVal sql As String, ByVal onRow As Action(Of SqliteDataReader), ParamArray values() As Object)
             Using connection As New SqliteConnection(New SqliteConnectionStringBuilder With {.DataSource = databaseFile, .Mode = SqliteOpenMode.ReadWrite}.ToString),

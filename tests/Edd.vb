@@ -29,4 +29,26 @@ Public Class Edd
     Public Function Codes(ByVal row As DataRow, Optional ByVal column As String = Nothing) As List(Of EddErrors)
         Return Handler.Errors(row, If(column Is Nothing, Nothing, row.Table.Columns(column)))
     End Function
+
+    ''' <summary>A new SQLite database file made from stubs/database.sql.</summary>
+    Public Shared Function NewDatabase() As String
+        Dim file As String = Path.GetTempFileName
+        Run(file, IO.File.ReadAllText(Path.Combine(AppContext.BaseDirectory, "database.sql")))
+        Return file
+    End Function
+
+    Public Shared Sub Insert(ByVal file As String, ByVal table As String, ParamArray values() As Object)
+        Run(file, String.Format("insert into {0} values ({1})", table, String.Join(", ", values.Select(Function(v, i) "$" & i))), values)
+    End Sub
+
+    Private Shared Sub Run(ByVal file As String, ByVal sql As String, ParamArray values() As Object)
+        Using connection As New SqliteConnection("Data Source=" & file), command As SqliteCommand = connection.CreateCommand
+            connection.Open()
+            command.CommandText = sql
+            For i As Integer = 0 To values.Length - 1
+                command.Parameters.AddWithValue("$" & i, If(values(i), DBNull.Value))
+            Next
+            command.ExecuteNonQuery()
+        End Using
+    End Sub
 End Class
