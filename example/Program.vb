@@ -15,7 +15,7 @@ Module Program
                 LoadEdd(args(1))
                 Dim count As Integer = 0
                 For Each table As DataTable In efd.Tables
-                    count += PrintRows(table)
+                    count += PrintRows(table, table.Rows.Cast(Of DataRow), True)
                 Next
                 Console.WriteLine("{0} errors", count)
             Case "create"
@@ -24,12 +24,18 @@ Module Program
             Case "presample"
                 Console.WriteLine(handler.PopulatePreSamplingEdd(efd, New EDDPackage(args(1), CInt(args(2))), args(3), args(4)))
                 For Each table As DataTable In efd.Tables
-                    PrintRows(table, False)
+                    PrintRows(table, table.Rows.Cast(Of DataRow), False)
                 Next
+            Case "edit"
+                LoadEdd(args(1))
+                Dim row As DataRow = efd.Tables(args(2)).Rows(CInt(args(3)) - 1)
+                Edit(row, args(4), args(5), If(args.Length > 6, args(6), Nothing))
+                PrintRows(row.Table, {row}, True)
             Case Else
                 Console.Error.WriteLine("usage: check <folder>" & vbLf &
                     "       create <folder> <table> <function> [<database> <target-table>]" & vbLf &
-                    "       presample <database> <facility_id> <task_code> <Field|Lab>")
+                    "       presample <database> <facility_id> <task_code> <Field|Lab>" & vbLf &
+                    "       edit <folder> <table> <row> <column> <value> [<database>]")
                 Return 2
         End Select
         Return 0
@@ -82,25 +88,37 @@ Module Program
         Next
     End Sub
 
-    ''' <summary>Prints a table's rows tab-delimited under its column names, each row followed by its errors; returns how many.</summary>
-    Private Function PrintRows(ByVal table As DataTable, Optional ByVal withErrors As Boolean = True) As Integer
+    ''' <summary>
+    ''' Writes value into the row's cell through the grid, as a user's edit, then calls the handler's
+    ''' grid events. With a database, cas_rn offers rt_analyte's rows, of which the user picks the
+    ''' one with that cas_rn, and the list's close-up comes first.
+    ''' </summary>
+    Private Sub Edit(ByVal row As DataRow, ByVal key As String, ByVal value As String, ByVal database As String)
+        Dim column As New GridColumn(key)
+        If key = "cas_rn" AndAlso database IsNot Nothing Then
+            column.ValueList = New ValueList(New EDDPackage(database).Connection.ReadTables.Tables("rt_analyte"))
+            column.ValueList.SelectedRow = column.ValueList.Rows.Find(Function(r) r.Cells("cas_rn").Value.Equals(value))
+        End If
+        Dim e As New CellEventArgs(New GridCell(New GridRow(row), column))
+        e.Cell.Value = If(value = "", DBNull.Value, value)
+        If column.ValueList IsNot Nothing Then handler.Grid_AfterCellListCloseUp(Nothing, e, New GridHost)
+        handler.Grid_AfterCellUpdate(Nothing, e, New GridHost)
+    End Sub
+
+    ''' <summary>Prints rows of a table tab-delimited under its column names, each followed by its errors where asked; returns how many.</summary>
+    Private Function PrintRows(ByVal table As DataTable, ByVal rows As IEnumerable(Of DataRow), ByVal withErrors As Boolean) As Integer
         Dim count As Integer = 0
-        If table.Rows.Count = 0 Then Return 0
+        If Not rows.Any Then Return 0
         Console.WriteLine("{0}:", table.TableName)
         Console.WriteLine(String.Join(vbTab, table.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName)))
-        For Each row As DataRow In table.Rows
+        For Each row As DataRow In rows
             Console.WriteLine(String.Join(vbTab, row.ItemArray.Select(AddressOf Text)))
-            If withErrors Then count += PrintErrors(row)
-        Next
-        Return count
-    End Function
-
-    Private Function PrintErrors(ByVal row As DataRow) As Integer
-        Dim count As Integer = 0
-        For Each column As DataColumn In row.Table.Columns.Cast(Of DataColumn).Prepend(Nothing)
-            For Each code As EddErrors In handler.Errors(row, column)
-                Console.WriteLine("  {0}  {1}  {2}", If(column Is Nothing, "(row)", column.ColumnName), code, handler.ErrorMessage(code))
-                count += 1
+            If Not withErrors Then Continue For
+            For Each column As DataColumn In table.Columns.Cast(Of DataColumn).Prepend(Nothing)
+                For Each code As EddErrors In handler.Errors(row, column)
+                    Console.WriteLine("  {0}  {1}  {2}", If(column Is Nothing, "(row)", column.ColumnName), code, handler.ErrorMessage(code))
+                    count += 1
+                Next
             Next
         Next
         Return count
