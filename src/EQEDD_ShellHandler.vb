@@ -249,8 +249,8 @@ Partial Public Class EQEDD_ShellHandler
     End Sub
 
     ''' <summary>
-    ''' Location column changes. coord_type_code belongs to two rules, the LAT LONG datum rule and
-    ''' the alternate coordinate group, so both ERR32 and ERR35 run for it.
+    ''' Location column changes. coord_type_code belongs to three rules, the LAT LONG datum rule, the
+    ''' alternate coordinate group and the accuracy columns, so ERR32, ERR35 and ERR34 run for it.
     ''' </summary>
     Private Sub CheckShell_LOC_v2(ByVal sender As Object, ByVal e As DataColumnChangeEventArgs)
         Select Case e.Column.ColumnName.ToLower
@@ -258,9 +258,13 @@ Partial Public Class EQEDD_ShellHandler
                 ERR29(e)
             Case "horz_datum_code", "coord_sys_desc"
                 ERR32(e)
+                ERR34(e)
             Case "coord_type_code"
                 ERR32(e)
                 ERR35(e)
+                ERR34(e)
+            Case "source_scale", "horz_accuracy_value", "horz_accuracy_unit", "horz_collect_method_code", "elev_accuracy_value", "elev_accuracy_unit", "elev_datum_code", "elev_collect_method_code", "verification_code", "reference_point", "geometric_type_code", "rank"
+                ERR34(e)
             Case "alt_x_coord", "alt_y_coord", "identifier"
                 ERR35(e)
             Case "depth_to_bottom_of_screen", "depth_to_top_of_screen"
@@ -1166,41 +1170,41 @@ Partial Public Class EQEDD_ShellHandler
 #Region "specific logic for lookups and static files"
     ''' <summary>
     ''' Each conditional_ function decides whether one field-measurement record is created from its
-    ''' source column. An empty string gives False and any other text gives True; the length is read
-    ''' at run time on the stored value.
+    ''' source column. An empty or null value gives False and any other value gives True; the length
+    ''' is read on the value's text.
     ''' </summary>
     Public Function conditional_temp(ByVal eddRow As DataRow) As Boolean
-        If eddRow.Item("temperature").length = 0 Then
+        If eddRow.Item("temperature").ToString.Length = 0 Then
             Return False
         End If
         Return True
     End Function
     Public Function conditional_spcond(ByVal eddRow As DataRow) As Boolean
-        If eddRow.Item("specific_conductance").length = 0 Then
+        If eddRow.Item("specific_conductance").ToString.Length = 0 Then
             Return False
         End If
         Return True
     End Function
     Public Function conditional_do(ByVal eddRow As DataRow) As Boolean
-        If eddRow.Item("dissolved_oxygen").length = 0 Then
+        If eddRow.Item("dissolved_oxygen").ToString.Length = 0 Then
             Return False
         End If
         Return True
     End Function
     Public Function conditional_ph(ByVal eddRow As DataRow) As Boolean
-        If eddRow.Item("ph").length = 0 Then
+        If eddRow.Item("ph").ToString.Length = 0 Then
             Return False
         End If
         Return True
     End Function
     Public Function conditional_orp(ByVal eddRow As DataRow) As Boolean
-        If eddRow.Item("orp").length = 0 Then
+        If eddRow.Item("orp").ToString.Length = 0 Then
             Return False
         End If
         Return True
     End Function
     Public Function conditional_turbidity(ByVal eddRow As DataRow) As Boolean
-        If eddRow.Item("turbidity").length = 0 Then
+        If eddRow.Item("turbidity").ToString.Length = 0 Then
             Return False
         End If
         Return True
@@ -1210,19 +1214,19 @@ Partial Public Class EQEDD_ShellHandler
     ''' above.
     ''' </summary>
     Public Function conditional_h2s(ByVal eddRow As DataRow) As Boolean
-        If eddRow.Item("headspace_h2s").length = 0 Then
+        If eddRow.Item("headspace_h2s").ToString.Length = 0 Then
             Return False
         End If
         Return True
     End Function
     Public Function conditional_lel(ByVal eddRow As DataRow) As Boolean
-        If eddRow.Item("headspace_lel").length = 0 Then
+        If eddRow.Item("headspace_lel").ToString.Length = 0 Then
             Return False
         End If
         Return True
     End Function
     Public Function conditional_co2(ByVal eddRow As DataRow) As Boolean
-        If eddRow.Item("headspace_co2").length = 0 Then
+        If eddRow.Item("headspace_co2").ToString.Length = 0 Then
             Return False
         End If
         Return True

@@ -87,6 +87,10 @@ Public Class CheckTests
         For Each column As String In {"datum_start_date", "horz_datum_code", "depth_to_top_of_screen", "alt_y_coord", "coord_type_code", "identifier"}
             Assert.Empty(edd.Codes(location, column))
         Next
+        Dim accuracy As DataRow = edd.Add("Shell_LOC_v2", "horz_accuracy_value", "0.5")
+        Assert.Equal({EddErrors.Error66}, edd.Codes(accuracy, "coord_type_code"))
+        edd.Edit(accuracy, "coord_sys_desc", "LAT LONG")
+        Assert.Empty(edd.Codes(accuracy, "coord_type_code"))
 
         Dim well As DataRow = edd.Add("Shell_WELL_v2", "step_or_linear", "step")
         Assert.Equal({EddErrors.Error11}, edd.Codes(well, "datum_start_date"))

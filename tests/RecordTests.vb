@@ -35,6 +35,7 @@ Public Class RecordTests
                                        "turbidity:turbidity", "h2s:headspace_h2s", "lel:headspace_lel", "co2:headspace_co2"}
             Dim name As String = "conditional_" & reading.Split(":")(0)
             Assert.False(CallByName(handler, name, CallType.Method, empty))
+            Assert.False(CallByName(handler, name, CallType.Method, edd.Add("Shell_FRES_v2", reading.Split(":")(1), Nothing)), name)
             Assert.True(CallByName(handler, name, CallType.Method, edd.Add("Shell_FRES_v2", reading.Split(":")(1), "1")), name)
         Next
     End Sub
