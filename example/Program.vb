@@ -43,7 +43,7 @@ Module Program
 
     ''' <summary>
     ''' Loads each table from folder/table.txt (tab-delimited, column names on the first line; an
-    ''' empty field keeps the column's default), then writes every cell back once so that each
+    ''' empty field stays null), then writes every cell back once so that each
     ''' check runs on complete rows.
     ''' </summary>
     Private Sub LoadEdd(ByVal folder As String)

@@ -30,11 +30,10 @@ Public Class RecordTests
         Assert.True(handler.Populate_construct_contractor(edd.Add("Shell_WELL_v2", "construct_contractor", "ACME")))
         Assert.False(handler.Populate_lab_name_code(edd.Add("Shell_TRSQC_v2")))
 
-        Dim empty As DataRow = edd.Add("Shell_FRES_v2")
         For Each reading As String In {"temp:temperature", "spcond:specific_conductance", "do:dissolved_oxygen", "ph:ph", "orp:orp",
                                        "turbidity:turbidity", "h2s:headspace_h2s", "lel:headspace_lel", "co2:headspace_co2"}
             Dim name As String = "conditional_" & reading.Split(":")(0)
-            Assert.False(CallByName(handler, name, CallType.Method, empty))
+            Assert.False(CallByName(handler, name, CallType.Method, edd.Add("Shell_FRES_v2", reading.Split(":")(1), "")), name)
             Assert.False(CallByName(handler, name, CallType.Method, edd.Add("Shell_FRES_v2", reading.Split(":")(1), Nothing)), name)
             Assert.True(CallByName(handler, name, CallType.Method, edd.Add("Shell_FRES_v2", reading.Split(":")(1), "1")), name)
         Next
