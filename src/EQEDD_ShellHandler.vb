@@ -683,8 +683,8 @@ Partial Public Class EQEDD_ShellHandler
         ' Only the shape of the value is tested: two parts around one colon, an hour part of at
         ' most two characters and a minute part of exactly two. So 9:30 and 23:59 pass, while 930,
         ' 9:3 and 1:2:3 fail.
-        Dim tmp() As String = value.Split(":")
-        If tmp.Length = 2 AndAlso tmp(0).Length <= 2 AndAlso tmp(1).Length = 2 Then
+        Dim timeParts() As String = value.Split(":")
+        If timeParts.Length = 2 AndAlso timeParts(0).Length <= 2 AndAlso timeParts(1).Length = 2 Then
             Return True
         Else : Return False
         End If
@@ -700,8 +700,8 @@ Partial Public Class EQEDD_ShellHandler
         With e.Row
             If Not .IsNull("sample_time") AndAlso isValidTime(.Item("sample_time").ToString) Then
                 RemoveError(e.Row, e.Row.Table.Columns("sample_time"), EddErrors.Error71)
-                Dim tmp() As String = .Item("sample_time").ToString.Split(":")
-                If tmp.Length = 2 AndAlso tmp(0).Length = 1 AndAlso tmp(1).Length = 2 Then
+                Dim timeParts() As String = .Item("sample_time").ToString.Split(":")
+                If timeParts.Length = 2 AndAlso timeParts(0).Length = 1 AndAlso timeParts(1).Length = 2 Then
                     ' Writing the padded value raises ColumnChanged again and reaches this method
                     ' a second time. For example, 7:45 becomes 07:45; on the second pass the hour
                     ' has two digits, so nothing further is written and the recursion stops.
@@ -797,8 +797,8 @@ Partial Public Class EQEDD_ShellHandler
         With e.Row
             If Not .IsNull("measurement_time") AndAlso isValidTime(.Item("measurement_time").ToString) Then
                 RemoveError(e.Row, e.Row.Table.Columns("measurement_time"), EddErrors.Error71)
-                Dim tmp() As String = .Item("measurement_time").ToString.Split(":")
-                If tmp.Length = 2 AndAlso tmp(0).Length = 1 AndAlso tmp(1).Length = 2 Then
+                Dim timeParts() As String = .Item("measurement_time").ToString.Split(":")
+                If timeParts.Length = 2 AndAlso timeParts(0).Length = 1 AndAlso timeParts(1).Length = 2 Then
                     .Item("measurement_time") = "0" & .Item("measurement_time")
                 End If
             End If
@@ -992,22 +992,22 @@ Partial Public Class EQEDD_ShellHandler
     ''' first 20 characters; a null or shorter value is returned as stored.
     ''' </summary>
     Public Function HandleSubcontractorLongNames(ByVal eddRow As DataRow)
-        Dim returnValue As String
+        Dim columnName As String
         Dim source As String = eddRow.Table.TableName.ToUpper
 
         Select Case source
             Case "Shell_LOC_v2".ToUpper
-                returnValue = "subcontractor_name_code"
+                columnName = "subcontractor_name_code"
             Case "Shell_TRSQC_v2".ToUpper
-                returnValue = "lab_name_code"
+                columnName = "lab_name_code"
             Case "Shell_WELL_v2".ToUpper
-                returnValue = "construct_contractor"
+                columnName = "construct_contractor"
         End Select
         ' AndAlso keeps the run-time length call from being made on DBNull.
-        If Not eddRow.Item(returnValue) Is DBNull.Value AndAlso eddRow(returnValue).length() > 20 Then
-            Return CStr(eddRow.Item(returnValue)).Substring(0, 20)
+        If Not eddRow.Item(columnName) Is DBNull.Value AndAlso eddRow(columnName).length() > 20 Then
+            Return CStr(eddRow.Item(columnName)).Substring(0, 20)
         End If
-        Return (eddRow.Item(returnValue))
+        Return eddRow.Item(columnName)
     End Function
 
     ''' <summary>
@@ -1248,16 +1248,16 @@ Partial Public Class EQEDD_ShellHandler
         ' converted result for the mapped column. ug/l and ug/kg are divided by 1000 into mg/l and
         ' mg/kg. ppb is divided by 1000 and labelled mg/l for a water matrix, mg/kg for SO and ppm
         ' otherwise. Any other unit passes through. For example, 250 ug/l becomes 0.25 mg/l.
-        Dim resultUnit, detectionLimitUnit, labMatrixCode, result_value As String
+        Dim resultUnit, detectionLimitUnit, labMatrixCode As String
         Dim resultValueIsNumeric, methodDetectionLimitIsNumeric, reportingDetectionLimitIsNumeric As Boolean
-        Dim converted_result_value, metho_detection_limit, reporting_detection_limit As Double
+        Dim result_value, method_detection_limit, reporting_detection_limit As Double
         Dim converted_result_numeric, converted_mdl, converted_rdl As Object
 
         ' Getting original values
-        resultValueIsNumeric = Double.TryParse(eddrow("result_value").ToString, Globalization.NumberStyles.Float, Nothing, converted_result_value)
+        resultValueIsNumeric = Double.TryParse(eddrow("result_value").ToString, Globalization.NumberStyles.Float, Nothing, result_value)
         ' The detection limits are parsed with NumberStyles.Any, which also accepts currency
         ' symbols and thousands separators; the result uses Float.
-        methodDetectionLimitIsNumeric = Double.TryParse(eddrow("method_detection_limit").ToString, Globalization.NumberStyles.Any, Nothing, metho_detection_limit)
+        methodDetectionLimitIsNumeric = Double.TryParse(eddrow("method_detection_limit").ToString, Globalization.NumberStyles.Any, Nothing, method_detection_limit)
         reportingDetectionLimitIsNumeric = Double.TryParse(eddrow("reporting_detection_limit").ToString, Globalization.NumberStyles.Any, Nothing, reporting_detection_limit)
 
         ' Converting Result Unit
@@ -1267,7 +1267,7 @@ Partial Public Class EQEDD_ShellHandler
         Select Case resultUnit
             Case "ug/l"
                 If resultValueIsNumeric Then
-                    converted_result_numeric = converted_result_value / 1000
+                    converted_result_numeric = result_value / 1000
                 Else
                     converted_result_numeric = eddrow("result_value")
                 End If
@@ -1275,7 +1275,7 @@ Partial Public Class EQEDD_ShellHandler
                 targetRow("result_unit") = "mg/l"
             Case "ug/kg"
                 If resultValueIsNumeric Then
-                    converted_result_numeric = converted_result_value / 1000
+                    converted_result_numeric = result_value / 1000
                 Else
                     converted_result_numeric = eddrow("result_value")
                 End If
@@ -1287,7 +1287,7 @@ Partial Public Class EQEDD_ShellHandler
                 ' mg/kg; with any other matrix it becomes 0.5 ppm.
                 If (waterMatrix.Contains(labMatrixCode)) Then
                     If resultValueIsNumeric Then
-                        converted_result_numeric = converted_result_value / 1000
+                        converted_result_numeric = result_value / 1000
                     Else
                         converted_result_numeric = eddrow("result_value")
                     End If
@@ -1295,7 +1295,7 @@ Partial Public Class EQEDD_ShellHandler
                     targetRow("result_unit") = "mg/l"
                 ElseIf labMatrixCode.Equals("SO") Then
                     If resultValueIsNumeric Then
-                        converted_result_numeric = converted_result_value / 1000
+                        converted_result_numeric = result_value / 1000
                     Else
                         converted_result_numeric = eddrow("result_value")
                     End If
@@ -1303,7 +1303,7 @@ Partial Public Class EQEDD_ShellHandler
                     targetRow("result_unit") = "mg/kg"
                 Else
                     If resultValueIsNumeric Then
-                        converted_result_numeric = converted_result_value / 1000
+                        converted_result_numeric = result_value / 1000
                     Else
                         converted_result_numeric = eddrow("result_value")
                     End If
@@ -1315,7 +1315,7 @@ Partial Public Class EQEDD_ShellHandler
             Case Else
 
                 If resultValueIsNumeric Then
-                    converted_result_numeric = converted_result_value
+                    converted_result_numeric = result_value
                 Else
                     converted_result_numeric = eddrow("result_value")
                 End If
@@ -1331,7 +1331,7 @@ Partial Public Class EQEDD_ShellHandler
         Select Case detectionLimitUnit
             Case "ug/l"
                 If methodDetectionLimitIsNumeric Then
-                    converted_mdl = metho_detection_limit / 1000
+                    converted_mdl = method_detection_limit / 1000
                 Else
                     converted_mdl = eddrow("method_detection_limit")
                 End If
@@ -1347,7 +1347,7 @@ Partial Public Class EQEDD_ShellHandler
                 targetRow("detection_limit_unit") = "mg/l"
             Case "ug/kg"
                 If methodDetectionLimitIsNumeric Then
-                    converted_mdl = metho_detection_limit / 1000
+                    converted_mdl = method_detection_limit / 1000
                 Else
                     converted_mdl = eddrow("method_detection_limit")
                 End If
@@ -1365,7 +1365,7 @@ Partial Public Class EQEDD_ShellHandler
                 labMatrixCode = eddrow("lab_matrix_code").ToString
                 If (waterMatrix.Contains(labMatrixCode)) Then
                     If methodDetectionLimitIsNumeric Then
-                        converted_mdl = metho_detection_limit / 1000
+                        converted_mdl = method_detection_limit / 1000
                     Else
                         converted_mdl = eddrow("method_detection_limit")
                     End If
@@ -1381,7 +1381,7 @@ Partial Public Class EQEDD_ShellHandler
                     targetRow("detection_limit_unit") = "mg/l"
                 ElseIf labMatrixCode.Equals("SO") Then
                     If methodDetectionLimitIsNumeric Then
-                        converted_mdl = metho_detection_limit / 1000
+                        converted_mdl = method_detection_limit / 1000
                     Else
                         converted_mdl = eddrow("method_detection_limit")
                     End If
@@ -1397,7 +1397,7 @@ Partial Public Class EQEDD_ShellHandler
                     targetRow("detection_limit_unit") = "mg/kg"
                 Else
                     If methodDetectionLimitIsNumeric Then
-                        converted_mdl = metho_detection_limit / 1000
+                        converted_mdl = method_detection_limit / 1000
                     Else
                         converted_mdl = eddrow("method_detection_limit")
                     End If
