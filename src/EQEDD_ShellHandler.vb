@@ -716,7 +716,8 @@ Partial Public Class EQEDD_ShellHandler
     ''' <summary>
     ''' coord_sys_desc is upper-cased, and a null one becomes an empty string. So lat long in any
     ''' case switches the requirement off, while a null system leaves it on whenever coord_type_code
-    ''' is null and any listed column is filled.
+    ''' is null and any listed column is filled. Where it is off, ERR35 decides coord_type_code's
+    ''' Error66, which both rules report.
     ''' </summary>
     Friend Sub ERR34(ByVal e As System.Data.DataColumnChangeEventArgs)
         '----------------------------------------------------------------
@@ -739,12 +740,12 @@ Partial Public Class EQEDD_ShellHandler
                     .Item("reference_point") Is DBNull.Value AndAlso _
                     .Item("geometric_type_code") Is DBNull.Value AndAlso _
                     .Item("rank") Is DBNull.Value Then
-                    RemoveError(e.Row, .Table.Columns("coord_type_code"), EddErrors.Error66)
+                    ERR35(e)
                 Else
                     AddError(e.Row, .Table.Columns("coord_type_code"), EddErrors.Error66)
                 End If
             Else
-                RemoveError(e.Row, .Table.Columns("coord_type_code"), EddErrors.Error66)
+                ERR35(e)
             End If
         End With
     End Sub

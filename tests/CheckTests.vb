@@ -91,6 +91,11 @@ Public Class CheckTests
         Assert.Equal({EddErrors.Error66}, edd.Codes(accuracy, "coord_type_code"))
         edd.Edit(accuracy, "coord_sys_desc", "LAT LONG")
         Assert.Empty(edd.Codes(accuracy, "coord_type_code"))
+        Dim alternate As DataRow = edd.Add("Shell_LOC_v2", "alt_x_coord", "5")
+        For Each column As DataColumn In alternate.Table.Columns
+            alternate(column) = alternate(column)
+        Next
+        Assert.Equal({EddErrors.Error66}, edd.Codes(alternate, "coord_type_code"))
 
         Dim well As DataRow = edd.Add("Shell_WELL_v2", "step_or_linear", "step")
         Assert.Equal({EddErrors.Error11}, edd.Codes(well, "datum_start_date"))
